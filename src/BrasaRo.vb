@@ -129,6 +129,7 @@ Public Class BrasaRo
 
             'Get  Details
             strSeries = "3"
+            hsh = New Hashtable()
             hsh.Add("gDate", m_date)
             hsh.Add("gSeries", m_IPOSeries)
             hsh.Add("gNumber", m_IPONumber)
@@ -157,7 +158,7 @@ Public Class BrasaRo
                 dsProducts.ReadXml(strCus)
                 ' ReadXml names the first table after the XML element, so it is renamed here
                 ' before the bindings are set up.
-                dsProducts.Tables(0).TableName = "Products"
+                dsProducts.Tables(0).TableName = "Product"
 
                 strSeries = "5"
                 ' Warehouse details are fetched only for a nonzero WarehouseCode. A reply without
