@@ -1,5 +1,6 @@
 ' Plain stand-in for the DevExpress report engine, which no registry serves here: a report is bands of
-' controls, and ExportToText writes their texts, the detail band once for each row of DataMember's table.
+' controls, and ExportToText writes their texts, the detail band once for each row of DataMember's table
+' (once, with the controls' own texts, when the report has no data source).
 Namespace DevExpress.XtraReports.UI
     Public Class XtraReport
         Public Property DataSource As Object
@@ -8,7 +9,7 @@ Namespace DevExpress.XtraReports.UI
 
         Public Sub ExportToText(writer As IO.TextWriter)
             For Each band In Bands
-                If TypeOf band Is DetailBand Then
+                If TypeOf band Is DetailBand AndAlso DataSource IsNot Nothing Then
                     For Each row As DataRow In CType(DataSource, DataSet).Tables(DataMember).Rows
                         writer.WriteLine(String.Join(" | ", band.Controls.Select(Function(c) If(c.DataBindings.TextFor(row), c.Text))))
                     Next
