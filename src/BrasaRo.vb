@@ -161,7 +161,8 @@ Public Class BrasaRo
                 dsProducts.Tables(0).TableName = "Product"
 
                 strSeries = "5"
-                ' Warehouse details are fetched only for a nonzero WarehouseCode. A reply without
+                ' The warehouse block runs only for a nonzero WarehouseCode. With zero, the
+                ' warehouse name and address cells keep their design-time text. A reply without
                 ' a StoreDetails element stops the print, with the header XML and the procedure
                 ' name in the message.
                 If dsMaster.Tables(0).Rows(0)("WarehouseCode") <> 0 Then
@@ -175,82 +176,82 @@ Public Class BrasaRo
                     Else
                         Throw New ApplicationException(strConvertedToPo & " - ssp_GetStoreDetails4PrintOut")
                     End If
-                End If
 
-                cusElement = CusDoc.DocumentElement.SelectSingleNode("//StoreDetails/Store")
+                    cusElement = CusDoc.DocumentElement.SelectSingleNode("//StoreDetails/Store")
 
-                strSeries = "6"
+                    strSeries = "6"
 
-                ' The brand name wins over the store name whenever it is non-empty. The chosen
-                ' name is reused for the "For ..." signature line.
-                If cusElement.Attributes("StoreBrandName").Value <> "" Then
-                    TransferStoreName = cusElement.Attributes("StoreBrandName").Value
+                    ' The brand name wins over the store name whenever it is non-empty. The chosen
+                    ' name is reused for the "For ..." signature line.
+                    If cusElement.Attributes("StoreBrandName").Value <> "" Then
+                        TransferStoreName = cusElement.Attributes("StoreBrandName").Value
 
-                Else
-                    TransferStoreName = cusElement.Attributes("StoreName").Value
-                End If
-
-
-                objPO.cellStoreBrandName.Text = TransferStoreName
-
-                strSeries = "7"
-
-                strSeries = "8"
-                ' Each non-empty address part becomes its own line ending in a comma and line
-                ' break. The city line is always written, with " - pincode" only when both are
-                ' present. For example, "Town" and "100200" give "Town - 100200.", while "Town"
-                ' alone gives "Town.".
-                If cusElement.Attributes("Address1").Value <> "" Then
-                    objCusAdd.Append(cusElement.Attributes("Address1").Value & "," & vbCrLf)
-                End If
-                If cusElement.Attributes("Address2").Value <> "" Then
-                    objCusAdd.Append(cusElement.Attributes("Address2").Value & "," & vbCrLf)
-                End If
-                If cusElement.Attributes("Address3").Value <> "" Then
-                    objCusAdd.Append(cusElement.Attributes("Address3").Value & "," & vbCrLf)
-                End If
-                If cusElement.Attributes("CityName").Value <> "" And cusElement.Attributes("Pincode").Value <> "" Then
-                    objCusAdd.Append(cusElement.Attributes("CityName").Value & " - " & cusElement.Attributes("Pincode").Value & "." & vbCrLf)
-                Else
-                    objCusAdd.Append(cusElement.Attributes("CityName").Value & "." & vbCrLf)
-                End If
-                ' Mobile and landline share one line when both exist, otherwise whichever one
-                ' exists is written. The line break after this block is always appended, so the
-                ' line slot stays even when both are empty.
-                If cusElement.Attributes("Mobile").Value <> "" And cusElement.Attributes("LandLine").Value <> "" Then
-                    objCusAdd.Append("Mobile : " & cusElement.Attributes("Mobile").Value & " , Telephone No : " & cusElement.Attributes("LandLine").Value)
-                Else
-                    If cusElement.Attributes("Mobile").Value <> "" Then
-                        objCusAdd.Append("Mobile : " & cusElement.Attributes("Mobile").Value & " ")
-                    ElseIf cusElement.Attributes("LandLine").Value <> "" Then
-                        objCusAdd.Append("Telephone No : " & cusElement.Attributes("LandLine").Value & " ")
+                    Else
+                        TransferStoreName = cusElement.Attributes("StoreName").Value
                     End If
-                End If
-                objCusAdd.Append(vbCrLf)
-                If cusElement.Attributes("Fax").Value <> "" And cusElement.Attributes("Email").Value <> "" Then
-                    objCusAdd.Append("Fax : " & cusElement.Attributes("Fax").Value & " , Email : " & cusElement.Attributes("Email").Value)
-                Else
-                    If cusElement.Attributes("Fax").Value <> "" Then
-                        objCusAdd.Append("Fax : " & cusElement.Attributes("Fax").Value & " ")
-                    ElseIf cusElement.Attributes("Email").Value <> "" Then
-                        objCusAdd.Append("Email :  " & cusElement.Attributes("Email").Value & " ")
+
+
+                    objPO.cellStoreBrandName.Text = TransferStoreName
+
+                    strSeries = "7"
+
+                    strSeries = "8"
+                    ' Each non-empty address part becomes its own line ending in a comma and line
+                    ' break. The city line is always written, with " - pincode" only when both are
+                    ' present. For example, "Town" and "100200" give "Town - 100200.", while "Town"
+                    ' alone gives "Town.".
+                    If cusElement.Attributes("Address1").Value <> "" Then
+                        objCusAdd.Append(cusElement.Attributes("Address1").Value & "," & vbCrLf)
                     End If
-                End If
+                    If cusElement.Attributes("Address2").Value <> "" Then
+                        objCusAdd.Append(cusElement.Attributes("Address2").Value & "," & vbCrLf)
+                    End If
+                    If cusElement.Attributes("Address3").Value <> "" Then
+                        objCusAdd.Append(cusElement.Attributes("Address3").Value & "," & vbCrLf)
+                    End If
+                    If cusElement.Attributes("CityName").Value <> "" And cusElement.Attributes("Pincode").Value <> "" Then
+                        objCusAdd.Append(cusElement.Attributes("CityName").Value & " - " & cusElement.Attributes("Pincode").Value & "." & vbCrLf)
+                    Else
+                        objCusAdd.Append(cusElement.Attributes("CityName").Value & "." & vbCrLf)
+                    End If
+                    ' Mobile and landline share one line when both exist, otherwise whichever one
+                    ' exists is written. The line break after this block is always appended, so the
+                    ' line slot stays even when both are empty.
+                    If cusElement.Attributes("Mobile").Value <> "" And cusElement.Attributes("LandLine").Value <> "" Then
+                        objCusAdd.Append("Mobile : " & cusElement.Attributes("Mobile").Value & " , Telephone No : " & cusElement.Attributes("LandLine").Value)
+                    Else
+                        If cusElement.Attributes("Mobile").Value <> "" Then
+                            objCusAdd.Append("Mobile : " & cusElement.Attributes("Mobile").Value & " ")
+                        ElseIf cusElement.Attributes("LandLine").Value <> "" Then
+                            objCusAdd.Append("Telephone No : " & cusElement.Attributes("LandLine").Value & " ")
+                        End If
+                    End If
+                    objCusAdd.Append(vbCrLf)
+                    If cusElement.Attributes("Fax").Value <> "" And cusElement.Attributes("Email").Value <> "" Then
+                        objCusAdd.Append("Fax : " & cusElement.Attributes("Fax").Value & " , Email : " & cusElement.Attributes("Email").Value)
+                    Else
+                        If cusElement.Attributes("Fax").Value <> "" Then
+                            objCusAdd.Append("Fax : " & cusElement.Attributes("Fax").Value & " ")
+                        ElseIf cusElement.Attributes("Email").Value <> "" Then
+                            objCusAdd.Append("Email :  " & cusElement.Attributes("Email").Value & " ")
+                        End If
+                    End If
 
-                strSeries = "9"
-                objCusAdd.Append(vbCrLf)
-                ' Every attribute read through .Value must exist on the Store element, because a
-                ' missing one makes Attributes(name) return Nothing. TIN and CST lines are added
-                ' only when they have a value.
-                If cusElement.Attributes("TINNumber").Value <> "" Then
-                    objCusAdd.Append("TIN : " & cusElement.Attributes("TINNumber").Value & vbCrLf)
-                End If
+                    strSeries = "9"
+                    objCusAdd.Append(vbCrLf)
+                    ' Every attribute read through .Value must exist on the Store element, because a
+                    ' missing one makes Attributes(name) return Nothing. TIN and CST lines are added
+                    ' only when they have a value.
+                    If cusElement.Attributes("TINNumber").Value <> "" Then
+                        objCusAdd.Append("TIN : " & cusElement.Attributes("TINNumber").Value & vbCrLf)
+                    End If
 
-                strSeries = "11"
-                If cusElement.Attributes("CSTNumber").Value <> "" Then
-                    objCusAdd.Append("CST : " & cusElement.Attributes("CSTNumber").Value & vbCrLf)
+                    strSeries = "11"
+                    If cusElement.Attributes("CSTNumber").Value <> "" Then
+                        objCusAdd.Append("CST : " & cusElement.Attributes("CSTNumber").Value & vbCrLf)
+                    End If
+                    objPO.CellStoreAddress.Text = objCusAdd.ToString()
                 End If
-                objPO.CellStoreAddress.Text = objCusAdd.ToString()
 
                 strSeries = "12.1"
                 objHeaderMessage = Web.Help.Helper.GetOptionValue4ParamKey("IPOHeaderMessage", m_StoreCode, Con, Nothing)
@@ -279,9 +280,8 @@ Public Class BrasaRo
                     Else
                         Throw New ApplicationException(strConvertedToPo & " - ssp_GetStoreDetails4PrintOut")
                     End If
+                    cusElement = CusDoc.DocumentElement.SelectSingleNode("//StoreDetails/Store")
                 End If
-
-                cusElement = CusDoc.DocumentElement.SelectSingleNode("//StoreDetails/Store")
 
                 strSeries = "15"
                 If m_StoreCode <> 0 Then

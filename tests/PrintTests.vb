@@ -39,7 +39,8 @@ Public Class PrintTests
                 insert into ipo_lines values (lastval(), 1, 'X1', 'Tea 250g', 3, 'Pack', 'VAT 5%', 100, 300),
                     (lastval(), 2, 'X2', 'Coffee 200g', 1.5, 'Tin', 'VAT 12%', 200, 300);
                 insert into ipo_headers (ipo_date, series, number, store_code, warehouse_code, total_amount, total_vat)
-                    values ('2026-11-15', 'T', 2, 9003, 9001, 10, 0), ('2026-11-15', 'T', 3, 9004, 9001, 10, 0);
+                    values ('2026-11-15', 'T', 2, 9003, 9001, 10, 0), ('2026-11-15', 'T', 3, 9004, 9001, 10, 0),
+                        ('2026-11-15', 'T', 4, 0, 0, 10, 0);
                 insert into ipo_lines select ipo_id, 1, 'X1', 'Tea 250g', 1, 'Pack', 'VAT 5%', 10, 10 from ipo_headers where series = 'T' and number > 1;", con).ExecuteNonQuery()
         End Using
         Return PrintHost.Start(folder)
@@ -90,6 +91,18 @@ For Test Brand
     Public Sub StoreDetailsMissingStopThePrint()
         Dim e = Assert.Throws(Of ApplicationException)(Function() Host.Print(IPODate, "T", 3, 9004, "1"))
         Assert.EndsWith(" - ssp_GetStoreDetails4PrintOut", e.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ZeroWarehouseAndStoreCodesLeaveTheirBlocksUnfilled()
+        Dim text = Host.Print(IPODate, "T", 4, 0, "1").Replace(vbCr, "")
+        Assert.StartsWith("
+
+TAX / CST INVOICE
+
+
+IPO NO : T4", text)
+        Assert.EndsWith("For " & vbLf, text)
     End Sub
 
     <Fact>
