@@ -37,7 +37,6 @@ Public Class BrasaRo
     Public Function CreatePrint() As Object Implements Shopaid.Interfaces.IPOPrint.CreatePrint
 
 
-        Dim strSeries As String = ""
         Dim SLANo As String = ""
         Dim PercentValue As Double = 0
         Dim strDocType As String
@@ -100,7 +99,6 @@ Public Class BrasaRo
             ' back open by the helper is used as it is.
             If Con.State <> ConnectionState.Open Then Con.Open()
 
-            strSeries = "1"
             objPO = New RIPO4IxviBex()
             hsh = New Hashtable()
 
@@ -110,7 +108,6 @@ Public Class BrasaRo
             m_date = Format(m_IPODate, "yyyy-MM-dd")
 
             'Get IPO Number
-            strSeries = "2"
             hsh.Add("gDate", m_date)
             hsh.Add("gSeries", m_IPOSeries)
             hsh.Add("gNumber", m_IPONumber)
@@ -128,7 +125,6 @@ Public Class BrasaRo
             StrIPONo = m_IPOSeries & m_IPONumber
 
             'Get  Details
-            strSeries = "3"
             hsh = New Hashtable()
             hsh.Add("gDate", m_date)
             hsh.Add("gSeries", m_IPOSeries)
@@ -141,7 +137,6 @@ Public Class BrasaRo
 
             m_IPONo = m_IPOSeries & m_IPONumber
 
-            strSeries = "4"
             ' The header helper returns the literal text "No Record Found" when nothing matches.
             ' In that case every fill step is skipped and the report is returned unfilled.
             If strConvertedToPo <> "No Record Found" Then
@@ -160,7 +155,6 @@ Public Class BrasaRo
                 ' before the bindings are set up.
                 dsProducts.Tables(0).TableName = "Product"
 
-                strSeries = "5"
                 ' The warehouse block runs only for a nonzero WarehouseCode. With zero, the
                 ' warehouse name and address cells keep their design-time text. A reply without
                 ' a StoreDetails element stops the print, with the header XML and the procedure
@@ -179,8 +173,6 @@ Public Class BrasaRo
 
                     cusElement = CusDoc.DocumentElement.SelectSingleNode("//StoreDetails/Store")
 
-                    strSeries = "6"
-
                     ' The brand name wins over the store name whenever it is non-empty. The chosen
                     ' name is reused for the "For ..." signature line.
                     If cusElement.Attributes("StoreBrandName").Value <> "" Then
@@ -193,9 +185,6 @@ Public Class BrasaRo
 
                     objPO.cellStoreBrandName.Text = TransferStoreName
 
-                    strSeries = "7"
-
-                    strSeries = "8"
                     ' Each non-empty address part becomes its own line ending in a comma and line
                     ' break. The city line is always written, with " - pincode" only when both are
                     ' present. For example, "Town" and "100200" give "Town - 100200.", while "Town"
@@ -237,7 +226,6 @@ Public Class BrasaRo
                         End If
                     End If
 
-                    strSeries = "9"
                     objCusAdd.Append(vbCrLf)
                     ' Every attribute read through .Value must exist on the Store element, because a
                     ' missing one makes Attributes(name) return Nothing. TIN and CST lines are added
@@ -246,14 +234,12 @@ Public Class BrasaRo
                         objCusAdd.Append("TIN : " & cusElement.Attributes("TINNumber").Value & vbCrLf)
                     End If
 
-                    strSeries = "11"
                     If cusElement.Attributes("CSTNumber").Value <> "" Then
                         objCusAdd.Append("CST : " & cusElement.Attributes("CSTNumber").Value & vbCrLf)
                     End If
                     objPO.CellStoreAddress.Text = objCusAdd.ToString()
                 End If
 
-                strSeries = "12.1"
                 objHeaderMessage = Web.Help.Helper.GetOptionValue4ParamKey("IPOHeaderMessage", m_StoreCode, Con, Nothing)
                 ' A store-level IPOHeaderMessage option replaces the default report title.
                 If objHeaderMessage <> "" Then
@@ -262,11 +248,9 @@ Public Class BrasaRo
                     objPO.lblHeaderMsg.Text = "TAX / CST INVOICE"
                 End If
 
-                strSeries = "13"
                 ' A fresh builder keeps the ordering store's address from being appended to the
                 ' warehouse address already placed in CellStoreAddress.
                 objCusAdd = New System.Text.StringBuilder()
-                strSeries = "14"
                 ' The ordering store block runs only for a nonzero StoreCode. With zero, the
                 ' customer name and address cells keep their design-time text.
                 If m_StoreCode <> 0 Then
@@ -283,7 +267,6 @@ Public Class BrasaRo
                     cusElement = CusDoc.DocumentElement.SelectSingleNode("//StoreDetails/Store")
                 End If
 
-                strSeries = "15"
                 If m_StoreCode <> 0 Then
                     If cusElement.Attributes("StoreBrandName").Value <> "" Then
                         CusName = cusElement.Attributes("StoreBrandName").Value
@@ -320,7 +303,6 @@ Public Class BrasaRo
                         End If
                     End If
 
-                    strSeries = "16"
                     objCusAdd.Append(vbCrLf)
                     If cusElement.Attributes("Fax").Value <> "" And cusElement.Attributes("Email").Value <> "" Then
                         objCusAdd.Append("Fax : " & cusElement.Attributes("Fax").Value & " , Email : " & cusElement.Attributes("Email").Value)
@@ -336,30 +318,21 @@ Public Class BrasaRo
                         objCusAdd.Append("TIN : " & cusElement.Attributes("TINNumber").Value & vbCrLf)
                     End If
 
-                    strSeries = "11"
                     If cusElement.Attributes("CSTNumber").Value <> "" Then
                         objCusAdd.Append("CST : " & cusElement.Attributes("CSTNumber").Value & vbCrLf)
                     End If
                     objPO.cellCusAddress.Text = objCusAdd.ToString()
-
-                    strSeries = "17"
                 End If
 
-                strSeries = "18"
                 objPO.CellIPONo.Text = "IPO NO : " & StrIPONo
 
-                strSeries = "19"
                 objPO.CellDate.Text = "IPO Date : " & dsMaster.Tables(0).Rows(0)("IPoDateNew")
 
 
-                strSeries = "20"
                 strPrecision = Web.Help.Helper.GetPrecision4Trans()
-
-                strSeries = "10.E"
 
                 strPrecision1 = Web.Help.Helper.GetPrecision4Reports()
 
-                strSeries = "11"
                 objPO.cellrod.Text = Format((qty), "FIXED")
                 ' Header totals are shown with the "Fixed" format: no thousands separator and two
                 ' decimals, so "1234.5" prints as "1234.50". Val reads only the leading numeric
@@ -368,7 +341,6 @@ Public Class BrasaRo
                 objPO.CellTaxAmt1.Text = Format(Val(dsMaster.Tables(0).Rows(0)("TotalVat")), "FIXED")
                 objPO.CellAmountInWords.Text = Web.Help.Helper.AmountInWords(Val(dsMaster.Tables(0).Rows(0)("TotalAmount")))
 
-                strSeries = "13"
                 intMaxRows = dsProducts.Tables(0).Rows.Count
 
                 ' Pads the product table to at least five rows with blank rows, so the grid always
@@ -386,7 +358,6 @@ Public Class BrasaRo
                 ' rows to anything that inspects row state.
                 dsProducts.Tables(0).AcceptChanges()
                 dsProducts.AcceptChanges()
-                strSeries = "14"
                 objPO.DataSource = dsProducts
                 objPO.DataMember = "Product"
 
@@ -402,8 +373,6 @@ Public Class BrasaRo
                 objPO.cellRate.DataBindings.Add("Text", dsProducts, "Product.PurchasePrice", strPrecision1)
                 objPO.cellAmount.DataBindings.Add("Text", dsProducts, "Product.TotalPrice", strPrecision1)
 
-                strSeries = "15"
-
                 Dim intQty As Double = 0.0
                 totalAmount = 0
                 totalTax = 0
@@ -418,7 +387,6 @@ Public Class BrasaRo
                     totalQty = totalQty + IIf(IsDBNull(crow("QuantityWithSaleUnit")), 0, crow("QuantityWithSaleUnit"))
                 Next
 
-                strSeries = "16"
                 objPO.CellTotalAmount.Text = Format((totalAmount), "FIXED")
                 objPO.celltotItems.Text = intMaxRows
                 objPO.cellTotalQty.Text = Format((totalQty), "FIXED")
