@@ -20,14 +20,8 @@ Public Class BrasaRo
     Dim m_isPending As Boolean
 
     Dim Con As Common.DbConnection
-    Dim Cmd As Common.DbCommand
 
-    Dim ParentFolderName As String
-    Dim ParamTable As Hashtable
-    Dim Adp As Common.DbDataAdapter
-    Dim Result As Object
     Dim m_date As String
-    Dim m_IPONo As String
 
     ''' <summary>
     ''' Reads the IPO header and lines as XML, fills the report from the warehouse and store
@@ -66,7 +60,6 @@ Public Class BrasaRo
         Dim hsh As Hashtable
 
         Dim strNumber As String
-        Dim strDate As String
         Dim qty As Double = 0
         Dim intMaxRows As Integer
         Dim objCusAdd As System.Text.StringBuilder = New System.Text.StringBuilder
@@ -78,15 +71,14 @@ Public Class BrasaRo
         Dim sbPrintPage As New System.Text.StringBuilder
         Dim strCus As System.IO.StringReader
 
-        Dim totalAmount As Double = 0.0F
-        Dim totalTax As Double = 0.0F
+        Dim totalAmount As Double = 0
         Dim totalQty As Double
         Try
 
             Dim isEnableIPOConnection As String = "0"
             ' Any non-empty EnableIPOConnection setting selects the carry bag connection. The
             ' value itself is never examined, so "0" or "false" also selects it.
-            If (System.Configuration.ConfigurationManager.AppSettings("EnableIPOConnection") IsNot Nothing) AndAlso System.Configuration.ConfigurationManager.AppSettings.Item("EnableIPOConnection").ToString() <> "" Then
+            If (System.Configuration.ConfigurationManager.AppSettings("EnableIPOConnection") IsNot Nothing) AndAlso System.Configuration.ConfigurationManager.AppSettings.Item("EnableIPOConnection") <> "" Then
                 isEnableIPOConnection = "1"
             End If
 
@@ -104,7 +96,6 @@ Public Class BrasaRo
 
             ' The date key is sent as four-digit year, two-digit month and two-digit day, zero
             ' padded, which does not depend on the server culture.
-            strDate = Format(m_IPODate, "yyyy-MM-dd")
             m_date = Format(m_IPODate, "yyyy-MM-dd")
 
             'Get IPO Number
@@ -134,8 +125,6 @@ Public Class BrasaRo
             hsh.Add("RCode", CInt(m_Mode))
 
             strReturn = Web.Util4IPOPrint.IPOPrintHelper.GetInternalPOCopyDetail4Print(Con, hsh, m_isPending, 0)
-
-            m_IPONo = m_IPOSeries & m_IPONumber
 
             ' The header helper returns the literal text "No Record Found" when nothing matches.
             ' In that case every fill step is skipped and the report is returned unfilled.
@@ -373,9 +362,7 @@ Public Class BrasaRo
                 objPO.cellRate.DataBindings.Add("Text", dsProducts, "Product.PurchasePrice", strPrecision1)
                 objPO.cellAmount.DataBindings.Add("Text", dsProducts, "Product.TotalPrice", strPrecision1)
 
-                Dim intQty As Double = 0.0
                 totalAmount = 0
-                totalTax = 0
                 totalQty = 0
                 ' Blank padding rows hold DBNull in every column and count as 0 here. This sum
                 ' comes from the lines, while the totals above come from the header record, and
@@ -383,7 +370,6 @@ Public Class BrasaRo
                 For Each crow As DataRow In dsProducts.Tables(0).Rows
 
                     totalAmount = totalAmount + IIf(IsDBNull(crow("TotalPrice")), 0, crow("TotalPrice"))
-                    intQty = 0
                     totalQty = totalQty + IIf(IsDBNull(crow("QuantityWithSaleUnit")), 0, crow("QuantityWithSaleUnit"))
                 Next
 
